@@ -26,12 +26,13 @@ Public Class Form1
             ' and must follow it for each box.
             OMRDemo.OMRDemo.OMR_GetMarkDensityPercent(OMRSession, Density)
             OMRDemo.OMRDemo.OMR_GetMarkSizePercent(OMRSession, Size)
-            ' A box is checked only when both readings reach their thresholds and unchecked only
-            ' when both fall short; a mix, such as density 12 with size 30, is Unknown.
-            If Density >= 10 And Size >= 40 Then
+            ' A box is checked only when it is recognized and both readings reach their thresholds, and
+            ' unchecked only when both fall short; a failed recognition or a mix, such as density 12
+            ' with size 30, is Unknown.
+            If R <> 0 And Density >= 10 And Size >= 40 Then
                 s = s + "#1 " + "CHECKED "
             Else
-                If Density < 10 And Size < 40 Then
+                If R <> 0 And Density < 10 And Size < 40 Then
                     s = s + "#1 " + "UNCHECKED "
                 Else
                     s = s + "#1 " + "Unknown "
@@ -43,10 +44,10 @@ Public Class Form1
             R = OMRDemo.OMRDemo.OMR_Recognize(OMRSession, DIB, 142, 102, 165, 126)
             OMRDemo.OMRDemo.OMR_GetMarkDensityPercent(OMRSession, Density)
             OMRDemo.OMRDemo.OMR_GetMarkSizePercent(OMRSession, Size)
-            If Density >= 10 And Size >= 40 Then
+            If R <> 0 And Density >= 10 And Size >= 40 Then
                 s = s + "#2 " + "CHECKED "
             Else
-                If Density < 10 And Size < 40 Then
+                If R <> 0 And Density < 10 And Size < 40 Then
                     s = s + "#2 " + "UNCHECKED "
                 Else
                     s = s + "#2 " + "Unknown "
@@ -58,10 +59,10 @@ Public Class Form1
             R = OMRDemo.OMRDemo.OMR_Recognize(OMRSession, DIB, 242, 102, 265, 126)
             OMRDemo.OMRDemo.OMR_GetMarkDensityPercent(OMRSession, Density)
             OMRDemo.OMRDemo.OMR_GetMarkSizePercent(OMRSession, Size)
-            If Density >= 10 And Size >= 40 Then
+            If R <> 0 And Density >= 10 And Size >= 40 Then
                 s = s + "#3 " + "CHECKED "
             Else
-                If Density < 10 And Size < 40 Then
+                If R <> 0 And Density < 10 And Size < 40 Then
                     s = s + "#3 " + "UNCHECKED "
                 Else
                     s = s + "#3 " + "Unknown "
@@ -74,10 +75,10 @@ Public Class Form1
             OMRDemo.OMRDemo.OMR_GetMarkDensityPercent(OMRSession, Density)
             OMRDemo.OMRDemo.OMR_GetMarkSizePercent(OMRSession, Size)
             ' The fourth box needs at least 15 percent density instead of 10.
-            If Density >= 15 And Size >= 40 Then
+            If R <> 0 And Density >= 15 And Size >= 40 Then
                 s = s + "#4 " + "CHECKED "
             Else
-                If Density < 15 And Size < 40 Then
+                If R <> 0 And Density < 15 And Size < 40 Then
                     s = s + "#4 " + "UNCHECKED "
                 Else
                     s = s + "#4 " + "Unknown "
