@@ -39,7 +39,7 @@ Public Class Form1
                 End If
             End If
             s = s + "(" + CStr(Density) + "/" + CStr(Size) + ")"
-            s = s + Chr(13) + Chr(10)
+            s = s + vbCrLf
 
             R = OMRDemo.OMRDemo.OMR_Recognize(OMRSession, DIB, 142, 102, 165, 126)
             OMRDemo.OMRDemo.OMR_GetMarkDensityPercent(OMRSession, Density)
@@ -54,7 +54,7 @@ Public Class Form1
                 End If
             End If
             s = s + "(" + CStr(Density) + "/" + CStr(Size) + ")"
-            s = s + Chr(13) + Chr(10)
+            s = s + vbCrLf
 
             R = OMRDemo.OMRDemo.OMR_Recognize(OMRSession, DIB, 242, 102, 265, 126)
             OMRDemo.OMRDemo.OMR_GetMarkDensityPercent(OMRSession, Density)
@@ -69,7 +69,7 @@ Public Class Form1
                 End If
             End If
             s = s + "(" + CStr(Density) + "/" + CStr(Size) + ")"
-            s = s + Chr(13) + Chr(10)
+            s = s + vbCrLf
 
             R = OMRDemo.OMRDemo.OMR_Recognize(OMRSession, DIB, 342, 102, 365, 126)
             OMRDemo.OMRDemo.OMR_GetMarkDensityPercent(OMRSession, Density)
