@@ -32,6 +32,6 @@ Public Class OMRDemo
     ByRef signatureRight As Integer, ByRef SignatureBottom As Integer, _
     ByRef SignatureStrokeLengthPixel As Integer, ByRef SignatureStrokeAreaPixel As Integer, _
     ByRef SignaturePrePrintedCharactersCount As Integer, ByRef SignaturePrePrintedLinePixel As Integer, _
-    ByRef SingatureNoisePixel As Integer) As Integer
+    ByRef SignatureNoisePixel As Integer) As Integer
 End Class
 End Namespace
